@@ -1,0 +1,25 @@
+Option Explicit On
+Public Class equip_his
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+        Call mLoadLogLatest(Request.Params("Code"))
+    End Sub
+
+    Private Sub mLoadLogLatest(ByVal equipCode As String)
+        Dim ds As DataSet
+
+        ds = Daltenor.eMonitor.clsHIS.GetHISLogLatest(equipCode)
+        If (Not ds Is Nothing AndAlso ds.Tables(0).Rows.Count > 0) Then
+
+            For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
+
+                lblEquipCode.Text = ds.Tables(0).Rows(i)("EQUIP_CODE")
+                lblDateTime.Text = Format(ds.Tables(0).Rows(i)("EVENT_DATETIME"), "dd-MMM-yyyy HH:mm:ss tt")
+                lblMessage.Text = ds.Tables(0).Rows(i)("MESSAGE")
+                img.ImageUrl = System.Configuration.ConfigurationManager.AppSettings("hisRootFolder") & ds.Tables(0).Rows(i)("IMAGE_FOLDER")
+            Next
+        End If
+    End Sub
+End Class
