@@ -6,8 +6,11 @@ top=$(cd "$(dirname "$0")/.." && pwd)
 RESET=1 bash "$top/scripts/start.sh" || exit 1
 trap 'bash "$top/scripts/stop.sh"' EXIT
 dotnet build "$top/tests/Tests.vbproj" -v q -nologo >"$top/run/test-build.log" 2>&1 || { cat "$top/run/test-build.log"; exit 1; }
-runner=$(ls -d "$(dotnet nuget locals global-packages -l | sed 's/^[^/]*//')"/xunit.runner.console/2.9.3/tools/net4*/ | tail -1)
-MONO_IOMAP=all mono "$runner/xunit.console.exe" "$top/tests/bin/Tests.dll" -noappdomain -parallel none "$@" | tee "$top/run/test.log"
+runner=$(ls -d "$(dotnet nuget locals global-packages -l | sed 's/^[^/]*//')"/xunit.runner.console/2.9.3/tools/net48)
+# Mono does not give the tests their own Tests.dll.config: run them in the runner's domain, with it as the runner's config.
+rm -rf "$top/run/xunit" && cp -r "$runner" "$top/run/xunit"
+cp "$top/tests/bin/Tests.dll.config" "$top/run/xunit/xunit.console.exe.config"
+MONO_IOMAP=all mono "$top/run/xunit/xunit.console.exe" "$top/tests/bin/Tests.dll" -noappdomain -parallel none "$@" | tee "$top/run/test.log"
 summary=$(grep -E 'Total: [0-9]+' "$top/run/test.log" | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")
 failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$summary")

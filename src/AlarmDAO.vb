@@ -23,6 +23,7 @@ Public Class AlarmDAO
         Catch ex As Exception
             Throw ex
         Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
         Return alarms
     End Function

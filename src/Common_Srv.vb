@@ -164,6 +164,7 @@ Public Class Common_Srv
             dto = New Simple_Type_DTO
             dto.Code = pCode
             dto.Description = CType(reader.Item("DESCRIPTION"), String)
+            reader.Close()
 
         Catch ex As Exception
             Throw ex

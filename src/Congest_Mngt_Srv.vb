@@ -322,7 +322,7 @@ Public Class Congest_Mngt_Srv
             ' scores 120. Sorting descending puts the oldest events first.
             sSQL = "SELECT to_char(b.TIMESTAMP_MODIFIED,'DD-Mon-YYYY HH24:MI:SS') TIMESTAMP_MODIFIED,b.USER_MODIFIED,'',b.HIGHWAY_DIRECTION_CODE,b.CONGESTION_LEVEL_CODE,b.FROM_KM,b.TO_KM,   'Expired' as Status ,b.FID,'' As Last FROM congestion_reporting b WHERE SHOW_FLAG=0 ORDER BY (sysdate-EVENT_DATETIME)*24*60 desc"
         Else
-            sSQL = "SELECT to_char(b.TIMESTAMP_MODIFIED,'DD-Mon-YYYY HH24:MI:SS') TIMESTAMP_MODIFIED,b.USER_MODIFIED,a.NAMA_JALAN,b.HIGHWAY_DIRECTION_CODE,a.CONGESTION_STATUS,b.FROM_KM,b.TO_KM,   case        when EXPIRY_DATETIME < SYSDATE then 'Expired'    else 'Active'    end  as Status ,a.FID,'' As Last FROM LLMMAP.JALAN_LEBUHRAYA_WGS a, congestion_reporting b WHERE(a.fid = b.fid) AND a.fid >= 1000  AND SHOW_FLAG=1" & _
+            sSQL = "SELECT to_char(b.TIMESTAMP_MODIFIED,'DD-Mon-YYYY HH24:MI:SS') TIMESTAMP_MODIFIED,b.USER_MODIFIED,a.NAMA_JALAN,b.HIGHWAY_DIRECTION_CODE,a.CONGESTION_STATUS,b.FROM_KM,b.TO_KM,   case        when EXPIRY_DATETIME < SYSDATE then 'Expired'    else 'Active'    end  as Status ,a.FID,'' As Last FROM LLMMAP.JALAN_LEBUHRAYA_WGS a, congestion_reporting b WHERE(a.fid = b.fid) AND a.fid >= 1000  AND SHOW_FLAG=1 " & _
             "ORDER BY (sysdate-EVENT_DATETIME)*24*60 desc"
         End If
         Dim ds As New DataSet

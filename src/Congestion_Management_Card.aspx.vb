@@ -476,7 +476,7 @@ Public Class Congestion_Management_Card
                 Dim fName As String
                 Dim fSaveFile As String
 
-                Dim regPattern As String = "\\(?:.+)\\(.+)\.(.+)"
+                Dim regPattern As String = "^(?:.*\\)?(.+)\.(.+)$"
                 Dim reg As Regex = New Regex(regPattern)
                 Dim rMatch As Match = reg.Match(sFullPath)
 

@@ -154,7 +154,7 @@ Public Class Congestion_Management_List
 
     Protected Sub chkExpired_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkExpired.CheckedChanged
         Dim sExpired As String
-        Dim txtSearch As Label
+        Dim txtSearch As TextBox
         Try
             If chkExpired.Checked = True Then
                 sExpired = "Y"
@@ -162,7 +162,7 @@ Public Class Congestion_Management_List
                 sExpired = "N"
             End If
             ' Reuses the master page's search text so toggling expiry keeps the current search.
-            txtSearch = CType(Master.FindControl("txtSearch"), Label)
+            txtSearch = CType(Master.FindControl("txtSearch"), TextBox)
             If Validate() = True Then
                 Master.ParentGridView.DataSource = svr.RetrieveDS(sExpired, _
                         txtSearch.Text.Trim, _

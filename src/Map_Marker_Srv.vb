@@ -434,6 +434,7 @@ Public Class Map_Marker_Srv
             db.AddInParameter(oCmd, "USER_MODIFIED", DbType.String, DTO.user_modified)
             db.AddInParameter(oCmd, "TIMESTAMP_MODIFIED", DbType.DateTime, Now)
             db.AddInParameter(oCmd, "EVENT_DURATION", DbType.Int32, DTO.Duration)
+            db.ExecuteNonQuery(oCmd)
             ' Coordinates are derived from the kilometre the same way as in Insert. The
             ' existing ID is used because no new sequence value is drawn here.
             If (DTO.LOCATION_X = 0) Then
@@ -443,7 +444,6 @@ Public Class Map_Marker_Srv
                 UpdateMarkerLocation(DTO.ID, DTO.pFrom_Km, DTO.pTo_Km, DTO.LOCATION_X, DTO.LOCATION_Y)
                 DeleteTempMarker(DTO.ID)
             End If
-            db.ExecuteNonQuery(oCmd)
             Update4Map(DTO)
             Return 0
         Catch ex As Exception

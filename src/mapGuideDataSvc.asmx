@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="mapGuideDataSvc.asmx.vb" Class="Daltenor.Congest.mapGuideDataSvc" %>
