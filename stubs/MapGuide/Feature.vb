@@ -3,7 +3,6 @@
 ' properties are columns. Filters in MapGuide/FDO text ("No_Jalan = 'E1'", "NAME LIKE '%x%' AND
 ' (CATEGORY='1' OR CATEGORY='2')") become SQL with every literal a parameter.
 Imports System.Configuration
-Imports System.Linq
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 Imports Npgsql

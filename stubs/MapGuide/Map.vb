@@ -1,7 +1,6 @@
 ' Stand-in for the OSGeo.MapGuide web API and the MapGuide server it talks to: maps, their layers
 ' (as set in the MG_CONFIG file) and selections. A selection's XML is this stand-in's own format:
 ' <FeatureSet><Layer id="name"><Class id="schema:class"><ID>identity value</ID>...</Class></Layer></FeatureSet>
-Imports System.Linq
 Imports System.Xml.Linq
 
 Namespace OSGeo.MapGuide

@@ -1,7 +1,6 @@
 ' Stand-in for the OSGeo.MapGuide web API and the MapGuide server it talks to: web tier set-up,
 ' users and sessions, site connection and services. The config file named by MG_CONFIG (XML) holds
 ' the users, feature sources with their classes, layers and maps; sessions live in process memory.
-Imports System.Linq
 Imports System.Xml.Linq
 
 Namespace OSGeo.MapGuide
