@@ -32,14 +32,6 @@ Public Class MapTests
         Return Regex.Matches(selection, "<ID>(-?\d+)</ID>").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
     End Function
 
-    Private Shared Function Vals(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            d(kv(i)) = kv(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub GISMap_PicksLayoutAndOpensSession()
         Dim q = OpenMap("?type=TMCMAP")
@@ -61,11 +53,11 @@ Public Class MapTests
         ' DEFAULT_HIGHWAY now preselects the highway of a new congestion report
         Assert.Contains("<option selected=""selected"" value=""KESAS"">", c.GetPage("Congestion_Management_Card.aspx?action=NEW"))
         ' clinics are two categories
-        Dim found As String = c.PostBack(html, "imgBtnSearch.x", Vals("imgBtnSearch.x", "4", "imgBtnSearch.y", "4", "cboPOI", "KLINIK", "txtPoiSearch", "KLINIK"))
+        Dim found As String = c.PostBack(html, "imgBtnSearch.x", Pairs("imgBtnSearch.x", "4", "imgBtnSearch.y", "4", "cboPOI", "KLINIK", "txtPoiSearch", "KLINIK"))
         Assert.Contains(">KLINIK KESIHATAN BANGI</td><td class='tblcontent' align='Left'>JALAN BANGI<", found)
         Assert.Contains("zoom(7,'FeatId')", found)
         Assert.DoesNotContain("HOSPITAL KAJANG", found)
-        Dim none As String = c.PostBack(found, "imgBtnSearch.x", Vals("imgBtnSearch.x", "4", "imgBtnSearch.y", "4", "cboPOI", "HOSPITAL", "txtPoiSearch", "BANGI"))
+        Dim none As String = c.PostBack(found, "imgBtnSearch.x", Pairs("imgBtnSearch.x", "4", "imgBtnSearch.y", "4", "cboPOI", "HOSPITAL", "txtPoiSearch", "BANGI"))
         Assert.Contains("Your search did not return any results.", none)
     End Sub
 
@@ -81,15 +73,15 @@ Public Class MapTests
         Dim sid As String = OpenMap()("SESSION")
         ' a congestion report saved on the card (Shah Alam Expressway westbound); the map shows it
         c.PostBack(c.GetPage("TaskPane.aspx?WEBLAYOUT=LLMWEB"), "rptHighway$ctl01$lnkHighway", Nothing, False)
-        Dim card As String = c.PostBack(c.GetPage("Congestion_Management_Card.aspx?action=NEW"), P & "cboDirection", Vals(P & "cboDirection", "KESAS-WB"), False)
-        c.PostBack(card, "ctl00$btnSave", Vals(P & "txtFromKM", "3", P & "txtToKM", "4", P & "txtDuration", "60", P & "txtFromLocation", "Map test start"))
+        Dim card As String = c.PostBack(c.GetPage("Congestion_Management_Card.aspx?action=NEW"), P & "cboDirection", Pairs(P & "cboDirection", "KESAS-WB"), False)
+        c.PostBack(card, "ctl00$btnSave", Pairs(P & "txtFromKM", "3", P & "txtToKM", "4", P & "txtDuration", "60", P & "txtFromLocation", "Map test start"))
         Dim fid As Integer = Ids(Zoom("CONGESTION", "BulkCopy_id >= 1000")).Max()
         ' opened from the map (the viewer passes the selection URL-encoded; the card decodes it once more)
         Dim sel As String = Uri.EscapeDataString(Zoom("CONGESTION", "BulkCopy_id = " & fid))
         card = c.GetPage("Congestion_Management_Card.aspx?action=EDIT&source=MAP&SESSION=" & sid & "&SELECTION=" & Uri.EscapeDataString(sel))
         Assert.Contains("value=""Map test start""", card)
         ' edited to KM 4.5, expiring at once: a new segment on the map
-        c.PostBack(card, "ctl00$btnSave", Vals(P & "txtToKM", "4.5", P & "txtDuration", "0"))
+        c.PostBack(card, "ctl00$btnSave", Pairs(P & "txtToKM", "4.5", P & "txtDuration", "0"))
         Dim newFid As Integer = Ids(Zoom("CONGESTION", "BulkCopy_id >= 1000")).Max()
         Assert.NotEqual(fid, newFid)
         sel = Uri.EscapeDataString(Zoom("CONGESTION", "BulkCopy_id = " & newFid))
@@ -107,7 +99,7 @@ Public Class MapTests
             .LOCATION_X = "101.45", .LOCATION_Y = "3.01", .Duration = 60, .MARKER_CATEGORY = "ACC", .SHOW_STATUS = "1", .USER_CODE = "ADMIN"}))
         Dim key As String = Zoom("MAP_MARKER", "DESCRIPTION = 'Map test marker'")
         Assert.Single(Ids(key))
-        Dim marker As String = c.PostBack("<form action=""Map_Marker_Card.aspx?action=EDIT&amp;source=MAP"">", "Key", Vals("Key", Uri.EscapeDataString(key), "SESSION", sid))
+        Dim marker As String = c.PostBack("<form action=""Map_Marker_Card.aspx?action=EDIT&amp;source=MAP"">", "Key", Pairs("Key", Uri.EscapeDataString(key), "SESSION", sid))
         Assert.Contains("value=""Map test marker""", marker)
         c.PostBack(marker, P & "btnDeleteMarker")
         Assert.Equal("<FeatureSet />", Zoom("MAP_MARKER", "DESCRIPTION = 'Map test marker'"))
@@ -125,10 +117,10 @@ Public Class MapTests
         OpenMap()
         Dim html As String = c.GetPage("TestCongestion.aspx")
         ' a value that is no number clips nothing
-        c.PostBack(html, "Button1", Vals("txtId", "901", "txtKmFrom", "one", "txtKmTo", "2500", "txtCongestLevel", "H"))
+        c.PostBack(html, "Button1", Pairs("txtId", "901", "txtKmFrom", "one", "txtKmTo", "2500", "txtCongestLevel", "H"))
         Assert.Equal("<FeatureSet />", Zoom("CONGESTION", "BulkCopy_id = 901"))
         ' a segment of road 3 under the typed id and level
-        c.PostBack(html, "Button1", Vals("txtId", "900", "txtKmFrom", "1000", "txtKmTo", "2500.5", "txtCongestLevel", "H"))
+        c.PostBack(html, "Button1", Pairs("txtId", "900", "txtKmFrom", "1000", "txtKmTo", "2500.5", "txtCongestLevel", "H"))
         Try
             Assert.Equal(New List(Of Integer) From {3}, Ids(Zoom("CONGESTION", "BulkCopy_id = 900 AND CONGESTION_STATUS = 'H' AND NAMA_JALAN = 'aaa'")))
         Finally
