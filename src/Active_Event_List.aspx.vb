@@ -56,6 +56,7 @@ Public Class Active_Event_List
             RetrieveRecord("")
 
         Catch ex As Exception
+            MsgBox.Show(Me.Master.PanelID, ex.Message, MsgBox.MessageType.Error)
         Finally
 
 
@@ -137,6 +138,7 @@ Public Class Active_Event_List
         Try
             Master.OpenWindowWithParam("Map_Marker_Card.aspx", "FROMEVENT=True&SOURCE=FORM&ID=" & e.Row.Cells(9).Text, e, 750, 375)
         Catch ex As Exception
+            MsgBox.Show(Me.Master.PanelID, ex.Message, MsgBox.MessageType.Error)
         End Try
     End Function
 
@@ -177,6 +179,7 @@ Public Class Active_Event_List
                 dtoMap_Marker.ID = CInt(objDS.Tables(0).Rows(i)("ID"))
                 srvMapMarker.Delete(dtoMap_Marker)
             Next
+            RetrieveRecord("")
 
         Catch ex As Exception
             Throw ex

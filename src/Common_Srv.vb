@@ -9,12 +9,13 @@ Public Class Common_Srv
         Dim sql As String = "SELECT " & pValueFieldColumn & ", " & pTextFieldColumn & " FROM " & pTableName & " ORDER BY " & pTextFieldColumn
 
         Dim dto As Simple_Type_DTO
+        Dim reader As IDataReader = Nothing
         Try
 
             lst.Add(New Simple_Type_DTO("", ""))
             
             Dim cmd As DbCommand = db.GetSqlStringCommand(sql)
-            Dim reader As IDataReader = db.ExecuteReader(cmd)
+            reader = db.ExecuteReader(cmd)
             While reader.Read
                 dto = New Simple_Type_DTO
                 dto.Code = CType(reader.Item(pValueFieldColumn), String)
@@ -27,6 +28,7 @@ Public Class Common_Srv
             Throw ex
         Finally
             Try
+                If reader IsNot Nothing Then reader.Close()
             Catch ex As Exception
             End Try
 
@@ -60,10 +62,11 @@ Public Class Common_Srv
         Dim lst As New List(Of Simple_Type_DTO)
         Dim sql As String = "SELECT CODE, DESCRIPTION FROM " & pTableName & " ORDER BY DESCRIPTION"
         Dim dto As Simple_Type_DTO
+        Dim reader As IDataReader = Nothing
         Try
             lst.Add(New Simple_Type_DTO("", ""))
             Dim cmd As DbCommand = db.GetSqlStringCommand(sql)
-            Dim reader As IDataReader = db.ExecuteReader(cmd)
+            reader = db.ExecuteReader(cmd)
             While reader.Read
                 dto = New Simple_Type_DTO
                 dto.Code = CType(reader.Item("CODE"), String)
@@ -76,6 +79,7 @@ Public Class Common_Srv
             Throw ex
         Finally
             Try
+                If reader IsNot Nothing Then reader.Close()
             Catch ex As Exception
             End Try
 
@@ -93,13 +97,14 @@ Public Class Common_Srv
         End If
         sbSql.Append(" ORDER BY DESCRIPTION")
         Dim dto As Simple_Type_DTO
+        Dim reader As IDataReader = Nothing
         Try
             lst.Add(New Simple_Type_DTO("", ""))
             Dim cmd As DbCommand = db.GetSqlStringCommand(sbSql.ToString)
             If (pFillterRefColumn IsNot Nothing) Then
                 db.AddInParameter(cmd, "FILTERVALUE", DbType.String, pFillterRefValue)
             End If
-            Dim reader As IDataReader = db.ExecuteReader(cmd)
+            reader = db.ExecuteReader(cmd)
             While reader.Read
                 dto = New Simple_Type_DTO
                 dto.Code = CType(reader.Item("CODE"), String)
@@ -112,6 +117,7 @@ Public Class Common_Srv
             Throw ex
         Finally
             Try
+                If reader IsNot Nothing Then reader.Close()
             Catch ex As Exception
             End Try
 
@@ -152,22 +158,24 @@ Public Class Common_Srv
 
     Public Function GetInformation(ByVal pTablename As String, ByVal pCode As String) As Simple_Type_DTO
         Dim dto As Simple_Type_DTO
+        Dim reader As IDataReader = Nothing
         Try
 
             Dim cmd As DbCommand
             Dim sql As String = "SELECT * FROM " & pTablename & " WHERE CODE=:CODE "
             cmd = db.GetSqlStringCommand(sql)
             db.AddInParameter(cmd, "CODE", DbType.String, pCode)
-            Dim reader As IDataReader = db.ExecuteReader(cmd)
+            reader = db.ExecuteReader(cmd)
             If (reader.Read) Then
+                dto = New Simple_Type_DTO
+                dto.Code = pCode
+                dto.Description = CType(reader.Item("DESCRIPTION"), String)
             End If
-            dto = New Simple_Type_DTO
-            dto.Code = pCode
-            dto.Description = CType(reader.Item("DESCRIPTION"), String)
-            reader.Close()
 
         Catch ex As Exception
             Throw ex
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
         Return dto
     End Function

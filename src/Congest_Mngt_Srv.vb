@@ -153,9 +153,16 @@ Public Class Congest_Mngt_Srv
         Dim cnnWEB As IDbConnection = webDB.CreateConnection()
         Dim cnnDP As IDbConnection = dpDB.CreateConnection()
 
-        cnn.Open()
-        cnnWEB.Open()
-        cnnDP.Open()
+        Try
+            cnn.Open()
+            cnnWEB.Open()
+            cnnDP.Open()
+        Catch
+            cnn.Close()
+            cnnWEB.Close()
+            cnnDP.Close()
+            Throw
+        End Try
 
         Dim trans As IDbTransaction = cnn.BeginTransaction()
         Dim transWEB As IDbTransaction = cnnWEB.BeginTransaction()
@@ -189,6 +196,7 @@ Public Class Congest_Mngt_Srv
             ' and a maximum of 250 gives 1000. The same value becomes the segment's FID and
             ' BULKCOPY_ID and the report's FID, which is how the list queries join them (a.fid =
             ' b.fid).
+            db.ExecuteNonQuery(db.GetSqlStringCommand("LOCK TABLE LLMMAP.JALAN_LEBUHRAYA_WGS IN EXCLUSIVE MODE"), trans)
             FID = db.ExecuteScalar(CommandType.Text, "SELECT MAX(BULKCOPY_ID) FROM LLMMAP.JALAN_LEBUHRAYA_WGS")
             If FID < 1000 Then
                 FID = 1000
@@ -298,6 +306,7 @@ Public Class Congest_Mngt_Srv
                 Return True
             End If
         Catch ex As Exception
+            Throw ex
         End Try
     End Function
 
@@ -446,19 +455,22 @@ Public Class Congest_Mngt_Srv
         cmd = db.GetSqlStringCommand(strSQL)
         db.AddInParameter(cmd, "FID", DbType.String, param)
         idr = db.ExecuteReader(cmd)
-        Do While idr.Read
-            dto.pHighway_Code = Common.DbNull(idr.Item("Highway_Code"), DataType.String)
-            dto.pHighway_Direction_Code = Common.DbNull(idr.Item("Highway_Direction_Code"), DataType.String)
-            dto.pFrom_Km = Common.DbNull(idr.Item("From_Km"), DataType.Integer)
-            dto.pTo_Km = Common.DbNull(idr.Item("To_Km"), DataType.DateTime)
-            dto.pCongestion_Level_Code = Common.DbNull(idr.Item("Congestion_Level_Code"), DataType.String)
-            dto.pEvent_Datetime = Common.DbNull(idr.Item("Event_Datetime"), DataType.DateTime)
-            dto.pEvent_Duration = Common.DbNull(idr.Item("Event_Duration"), DataType.Decimal)
-            dto.pFrom_Location = Common.DbNull(idr.Item("FROM_LOCATION"), DataType.String)
-            dto.pTo_Location = Common.DbNull(idr.Item("TO_LOCATION"), DataType.String)
-            dto.pExpiry_Datetime = Common.DbNull(idr.Item("EXPIRY_DATETIME"), DataType.DateTime)
-        Loop
-        idr.Close()
+        Try
+            Do While idr.Read
+                dto.pHighway_Code = Common.DbNull(idr.Item("Highway_Code"), DataType.String)
+                dto.pHighway_Direction_Code = Common.DbNull(idr.Item("Highway_Direction_Code"), DataType.String)
+                dto.pFrom_Km = Common.DbNull(idr.Item("From_Km"), DataType.Integer)
+                dto.pTo_Km = Common.DbNull(idr.Item("To_Km"), DataType.Decimal)
+                dto.pCongestion_Level_Code = Common.DbNull(idr.Item("Congestion_Level_Code"), DataType.String)
+                dto.pEvent_Datetime = Common.DbNull(idr.Item("Event_Datetime"), DataType.DateTime)
+                dto.pEvent_Duration = Common.DbNull(idr.Item("Event_Duration"), DataType.Decimal)
+                dto.pFrom_Location = Common.DbNull(idr.Item("FROM_LOCATION"), DataType.String)
+                dto.pTo_Location = Common.DbNull(idr.Item("TO_LOCATION"), DataType.String)
+                dto.pExpiry_Datetime = Common.DbNull(idr.Item("EXPIRY_DATETIME"), DataType.DateTime)
+            Loop
+        Finally
+            idr.Close()
+        End Try
 
         Return dto
     End Function
@@ -473,9 +485,16 @@ Public Class Congest_Mngt_Srv
         Dim cnnWEB As IDbConnection = webDB.CreateConnection()
         Dim cnnDP As IDbConnection = dpDB.CreateConnection()
 
-        cnn.Open()
-        cnnWEB.Open()
-        cnnDP.Open()
+        Try
+            cnn.Open()
+            cnnWEB.Open()
+            cnnDP.Open()
+        Catch
+            cnn.Close()
+            cnnWEB.Close()
+            cnnDP.Close()
+            Throw
+        End Try
 
         Dim trans As IDbTransaction = cnn.BeginTransaction()
         Dim transWEB As IDbTransaction = cnnWEB.BeginTransaction()
@@ -483,6 +502,7 @@ Public Class Congest_Mngt_Srv
 
         Try
             ' Same allocation rule as Insert: highest BULKCOPY_ID + 1, never below 1000.
+            db.ExecuteNonQuery(db.GetSqlStringCommand("LOCK TABLE LLMMAP.JALAN_LEBUHRAYA_WGS IN EXCLUSIVE MODE"), trans)
             Dim FID As Integer = db.ExecuteScalar(CommandType.Text, "select max(BULKCOPY_ID) from llmmap.JALAN_LEBUHRAYA_WGS")
             If FID < 1000 Then
                 FID = 1000
@@ -546,7 +566,7 @@ Public Class Congest_Mngt_Srv
             Dim command2 As DbCommand
             command2 = db.GetSqlStringCommand(strSQL2)
             db.AddInParameter(command2, "bulkcopy_id", DbType.Decimal, obj.OLD_FID)
-            db.ExecuteNonQuery(command2)
+            db.ExecuteNonQuery(command2, trans)
 
             Dim strSQL3 As String = "DECLARE " & _
                      "geom_segment MDSYS.SDO_GEOMETRY; " & _

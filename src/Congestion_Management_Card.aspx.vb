@@ -77,7 +77,7 @@ Public Class Congestion_Management_Card
 
             End If
         Catch ex As Exception
-            Page.ClientScript.RegisterStartupScript(GetType(Page), "error", "<script type='text/javascript'>alert('" + ex.Message + "')</script>")
+            Page.ClientScript.RegisterStartupScript(GetType(Page), "error", "<script type='text/javascript'>alert('" + HttpUtility.JavaScriptStringEncode(ex.Message) + "')</script>")
         End Try
     End Sub
 
@@ -99,16 +99,16 @@ Public Class Congestion_Management_Card
         Dim _map As MgMap = New MgMap()
         _map.Open(_resourceService, "BASEMAP")
         Dim _selection As New MgSelectionBase(_map, uSTR)
-        Dim _layer As MgLayerBase = (_selection.GetLayers()(0))
-        Dim _resource As MgResourceIdentifier = New MgResourceIdentifier(_layer.GetFeatureSourceId())
-        Dim _schema As MgFeatureSchema = New MgFeatureSchema(_layer.GetFeatureClassName(), _layer.GetFeatureClassName())
-
-
-        Dim [myClass] As MgClassDefinition = New MgClassDefinition
-        [myClass] = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
 
         ' get the selected features
         If (_selection.GetLayers() IsNot Nothing) Then 'there's no selected layer and feature, just disable the function
+            Dim _layer As MgLayerBase = (_selection.GetLayers()(0))
+            Dim _resource As MgResourceIdentifier = New MgResourceIdentifier(_layer.GetFeatureSourceId())
+            Dim _schema As MgFeatureSchema = New MgFeatureSchema(_layer.GetFeatureClassName(), _layer.GetFeatureClassName())
+
+            Dim [myClass] As MgClassDefinition = New MgClassDefinition
+            [myClass] = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
+
             ' get the features intersecting the selection geometry
             Dim strIdentityProp As String
             Dim prop As MgPropertyDefinition
@@ -140,13 +140,14 @@ Public Class Congestion_Management_Card
                     End If
                 Next i
             End While
+            mdfFeatureReader.Close()
 
             Return retFID
         End If
     End Function
 
     Public Function AfterSaveRecord(ByVal sender As System.Object) As Integer Implements IMasterCard.AfterSaveRecord
-        If False Then
+        If Master.ErrorCode = Status.Success Then
             daltenor.Web.Framework.MsgBox.Show(Master.PanelID, "Congestion added successfully.")
         Else
             daltenor.Web.Framework.MsgBox.Show(Master.PanelID, "Failed to add congestion.")
@@ -435,6 +436,7 @@ Public Class Congestion_Management_Card
         cboDirection.DataValueField = "CODE"
         cboDirection.DataBind()
         cboDirection.Items.Insert(0, "Select Highway Direction")
+        hfdFid.Value = ""
     End Sub
 
     Protected Sub cboDirection_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDirection.SelectedIndexChanged
@@ -486,7 +488,7 @@ Public Class Congestion_Management_Card
 
                 Dim sUploadFolder As String = Path.GetFullPath(Server.MapPath(".\") & "Upload_Image\")
                 Dim sTargetPath As String = Path.GetFullPath(Path.Combine(sUploadFolder, fSaveFile))
-                If String.IsNullOrEmpty(fSaveFile) OrElse Not sTargetPath.StartsWith(sUploadFolder, StringComparison.OrdinalIgnoreCase) OrElse sTargetPath.Length <= sUploadFolder.Length Then
+                If String.IsNullOrEmpty(fSaveFile) OrElse Not MapMarker_Card.IsImageFileName(fSaveFile) OrElse Not sTargetPath.StartsWith(sUploadFolder, StringComparison.OrdinalIgnoreCase) OrElse sTargetPath.Length <= sUploadFolder.Length Then
                     Throw New Exception("Cannot upload file")
                 End If
 

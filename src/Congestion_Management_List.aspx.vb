@@ -52,6 +52,7 @@ Public Class Congestion_Management_List
             ' set event handler for openening window form
             Master.OpenWindowNew("Congestion_Management_Card.aspx", "from_list=true", 800, 600)
         Catch ex As Exception
+            MsgBox.Show(Master.PanelID, ex.Message, MsgBox.MessageType.Error)
         End Try
     End Sub
 
@@ -145,6 +146,7 @@ Public Class Congestion_Management_List
             End If
             Return 0
         Catch ex As Exception
+            MsgBox.Show(Master.PanelID, ex.Message, MsgBox.MessageType.Error)
         End Try
     End Function
 
@@ -237,6 +239,7 @@ Public Class Congestion_Management_List
                     sMsg = "Unable to delete congestions 01"
                 End If
             Catch ex As Exception
+                sMsg = "Unable to delete congestions 01"
                 MsgBox.Show(Me.Master.PanelID, "ERROR 00")
             End Try
 

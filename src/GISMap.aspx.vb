@@ -28,9 +28,8 @@ Partial Public Class GISMap
         Else
             ' based on time check
 
-            If DateTime.Now.Hour >= 21 And DateTime.Now.Minute < 59 Or DateTime.Now.Hour <= 6 And DateTime.Now.Minute < 59 Then
-                ' And binds before Or, so hours 21 to 6 get this layout except in minute 59; 22:59
-                ' gets the day one.
+            If DateTime.Now.Hour >= 21 Or DateTime.Now.Hour <= 6 Then
+                ' hours 21 to 6 get the night layout
                 webLayout = "Library://LLMTRAFIK/5_LAYOUTS/LLMWEB_UNKNOWN.WebLayout"
             Else
                 webLayout = "Library://LLMTRAFIK/5_LAYOUTS/LLMWEB.WebLayout"
@@ -54,6 +53,7 @@ Partial Public Class GISMap
 
             End If
         Catch ex As System.Exception
+            Throw
         End Try
 
     End Sub

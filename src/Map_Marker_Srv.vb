@@ -150,29 +150,32 @@ Public Class Map_Marker_Srv
         Dim oCmd As DbCommand = db.GetSqlStringCommand(lQuery)
         db.AddInParameter(oCmd, "ID", DbType.String, param)
         Dim dataReader As IDataReader = db.ExecuteReader(oCmd)
-        ' An ID with no match leaves the DTO at its defaults. The inner join with
-        ' Map_Marker_Category also drops markers whose category has no row there.
-        While dataReader.Read
-            DTO.COMPLETED_DATE = isDBValueNull(dataReader("COMPLETED_DATE"))
-            ' DESCRIPTION and HIGHWAY_CODE are read without the DBNull guard that the other
-            ' columns get.
-            DTO.DESCRIPTION = dataReader("DESCRIPTION")
-            DTO.EVENT_TIMESTAMP = isDBValueNull(dataReader("EVENT_TIMESTAMP"))
-            DTO.EXPIRY_DATE = isDBValueNull(dataReader("EXPIRY_DATE"))
-            DTO.HIGHWAY_CODE = dataReader("HIGHWAY_CODE")
-            DTO.IMAGE_FILE = isDBValueNull(dataReader("IMAGE_FILE"))
-            DTO.LOCATION_X = isDBValueNull(dataReader("LOCATION_X"))
-            DTO.LOCATION_Y = isDBValueNull(dataReader("LOCATION_Y"))
-            DTO.MARKER_CATEGORY = isDBValueNull(dataReader("MARKER_CATEGORY"))
-            DTO.MARKER_ICON = isDBValueNull(dataReader("MARKER_ICON"))
-            DTO.SHOW_STATUS = isDBValueNull(dataReader("SHOW_STATUS"))
-            DTO.USER_CODE = isDBValueNull(dataReader("USER_CODE"))
-            DTO.pFrom_Km = isDBValueNull(dataReader("From_Km"))
-            DTO.pTo_Km = isDBValueNull(dataReader("To_Km"))
-            DTO.pHigwhayDirection = isDBValueNull(dataReader("HIGHWAY_DIRECTION_CODE"))
-            DTO.Duration = isDBValueNull(dataReader("EVENT_DURATION"))
-        End While
-        dataReader.Close()
+        Try
+            ' An ID with no match leaves the DTO at its defaults. The inner join with
+            ' Map_Marker_Category also drops markers whose category has no row there.
+            While dataReader.Read
+                DTO.COMPLETED_DATE = isDBValueNull(dataReader("COMPLETED_DATE"))
+                ' DESCRIPTION and HIGHWAY_CODE are read without the DBNull guard that the other
+                ' columns get.
+                DTO.DESCRIPTION = dataReader("DESCRIPTION")
+                DTO.EVENT_TIMESTAMP = isDBValueNull(dataReader("EVENT_TIMESTAMP"))
+                DTO.EXPIRY_DATE = isDBValueNull(dataReader("EXPIRY_DATE"))
+                DTO.HIGHWAY_CODE = dataReader("HIGHWAY_CODE")
+                DTO.IMAGE_FILE = isDBValueNull(dataReader("IMAGE_FILE"))
+                DTO.LOCATION_X = isDBValueNull(dataReader("LOCATION_X"))
+                DTO.LOCATION_Y = isDBValueNull(dataReader("LOCATION_Y"))
+                DTO.MARKER_CATEGORY = isDBValueNull(dataReader("MARKER_CATEGORY"))
+                DTO.MARKER_ICON = isDBValueNull(dataReader("MARKER_ICON"))
+                DTO.SHOW_STATUS = isDBValueNull(dataReader("SHOW_STATUS"))
+                DTO.USER_CODE = isDBValueNull(dataReader("USER_CODE"))
+                DTO.pFrom_Km = isDBValueNull(dataReader("From_Km"))
+                DTO.pTo_Km = isDBValueNull(dataReader("To_Km"))
+                DTO.pHigwhayDirection = isDBValueNull(dataReader("HIGHWAY_DIRECTION_CODE"))
+                DTO.Duration = isDBValueNull(dataReader("EVENT_DURATION"))
+            End While
+        Finally
+            dataReader.Close()
+        End Try
         Return DTO
     End Function
 
@@ -258,9 +261,7 @@ Public Class Map_Marker_Srv
 
             Return 0
         Catch ex As Exception
-            ' Every failure in this method is reported with this message, whatever the cause.
-            ' That includes failures in the mirror insert.
-            Throw New Exception("KM out of range!")
+            Throw ex
         End Try
 
     End Function
@@ -289,8 +290,8 @@ Public Class Map_Marker_Srv
 
     ''' <summary>
     ''' Writes the first vertex of the temporary point geometry into LocationX/LocationY. If
-    ''' there is no row or the query fails, the error is swallowed and both values keep what the
-    ''' caller passed in.
+    ''' there is no row (the KM lies beyond the road) or the query fails, it throws "KM out of
+    ''' range!".
     ''' </summary>
     Public Function GetFromToKMSpatial(ByVal MarkerId As Integer, ByRef LocationX As Decimal, ByRef LocationY As Decimal)
         Dim lQuery As String = "SELECT R.ID, T.X, T.Y FROM TEMP_MARKER R,TABLE(SDO_UTIL.GETVERTICES(R.GEOMETRY)) T WHERE R.ID =:MARKERID"
@@ -303,7 +304,7 @@ Public Class Map_Marker_Srv
             LocationX = ds.Tables(0).Rows(0)(1)
             LocationY = ds.Tables(0).Rows(0)(2)
         Catch ex As Exception
-
+            Throw New Exception("KM out of range!")
         End Try
     End Function
 
@@ -347,9 +348,9 @@ Public Class Map_Marker_Srv
             ' built on db. Keep it matched when adding statements.
             lQuery = mQueryBuilderInsert("MAP_MARKER", "ID,DESCRIPTION,LOCATION_X,LOCATION_Y,FROM_KM,TO_KM,IMAGE_FILE,HIGHWAY_CODE,EVENT_TIMESTAMP,EXPIRY_DATE,USER_CODE,COMPLETED_DATE,MARKER_CATEGORY,HIGHWAY_DIRECTION_CODE,SHOW_STATUS,MARKER_ICON,EVENT_DURATION,TIMESTAMP_MODIFIED", 0)
             Dim oCmd As DbCommand = webDB.GetSqlStringCommand(lQuery)
-            ' The ID written to the display copies is read from the main database at this
-            ' moment, not taken from the DTO.
-            DTO.ID = db.ExecuteScalar(CommandType.Text, "select max(id) from map_marker")
+            ' The ID written to the display copies is the one the main database's sequence gave
+            ' this session's insert.
+            DTO.ID = GetCurrentId()
             webDB.AddInParameter(oCmd, "ID", DbType.Int32, DTO.ID)
             webDB.AddInParameter(oCmd, "DESCRIPTION", DbType.String, DTO.DESCRIPTION)
             webDB.AddInParameter(oCmd, "LOCATION_X", DbType.Double, DTO.LOCATION_X)
@@ -447,9 +448,7 @@ Public Class Map_Marker_Srv
             Update4Map(DTO)
             Return 0
         Catch ex As Exception
-            ' Any failure here, including one in Update4Map, is reported with this fixed
-            ' message.
-            Throw New Exception("KM out of range!")
+            Throw ex
         End Try
     End Function
 

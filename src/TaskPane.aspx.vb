@@ -73,6 +73,7 @@ Partial Public Class TaskPane
             ZoomInSelection(propertiesString)
             Return Nothing
         Catch ex As Exception
+            MsgBox.Show(UpdatePanel1, ex.Message, MsgBox.MessageType.Error)
         End Try
     End Function
     Private Function ZoomInSelection(ByVal selectionXml As String) As Integer
@@ -102,7 +103,7 @@ Partial Public Class TaskPane
 
             End If
         Catch ex As Exception
-
+            MsgBox.Show(UpdatePanel1, ex.Message, MsgBox.MessageType.Error)
         End Try
 
     End Sub
@@ -201,6 +202,7 @@ Partial Public Class TaskPane
 
                     PRecord = PRecord + 1
                 End While
+                myFeatureReader.Close()
 
                 Literal1.Text &= "</table>"
 
@@ -210,6 +212,7 @@ Partial Public Class TaskPane
             End If
 
         Catch ex As Exception
+            MsgBox.Show(UpdatePanel1, ex.Message, MsgBox.MessageType.Error)
         End Try
 
     End Sub

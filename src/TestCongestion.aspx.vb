@@ -20,7 +20,7 @@ Partial Public Class TestCongestion
             db.ExecuteNonQuery(CommandType.Text, sql)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterStartupScript(GetType(Page), "error", "<script type='text/javascript'>alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "')</script>")
         End Try
     End Sub
 

@@ -17,7 +17,9 @@ Public Class equip_cctv
     Private Sub showImage()
 
         Dim strImagePath As String = DALTENOR.Utility.DecryptText(Request.Params("ImagePath").Replace(" ", "+"))
+        Response.ContentType = "image/jpeg"
         Response.BinaryWrite(Daltenor.Web.DAL.clsCommon.GetBytesFromUrl(strImagePath))
+        Response.End()
     End Sub
 
     Private Sub mLoadCamera()
@@ -29,7 +31,9 @@ Public Class equip_cctv
         strImagePath = System.Configuration.ConfigurationManager.AppSettings("camRootFolder") _
                        & highwayCode & "/" & caId & ".web.jpg"
 
-        If Daltenor.Web.DAL.clsCommon.IsCamImageValid(strImagePath, "WEB") Then
+        ' The codes may not lead the path out of the camera folder.
+        If New Uri(strImagePath).AbsoluteUri.StartsWith(New Uri(System.Configuration.ConfigurationManager.AppSettings("camRootFolder")).AbsoluteUri) _
+           AndAlso Daltenor.Web.DAL.clsCommon.IsCamImageValid(strImagePath, "WEB") Then
             strImgUrl = DALTENOR.Utility.EncryptText(strImagePath)
             imgCam.ImageUrl = "equip_cctv.aspx?ImagePath=" & strImgUrl
             lblCam.Visible = False

@@ -16,7 +16,7 @@ Public Class equip_et
                 With ds.Tables(0).Rows(i)
 
                     lblEquipCode.Text = .Item("EQUIP_CODE")
-                    lblDateTime.Text = Format(.Item("EVENT_DATETIME"), "dd-MMM-yyyy HH:mm:ss tt")
+                    lblDateTime.Text = Format(.Item("EVENT_DATETIME"), "dd-MMM-yyyy hh:mm:ss tt")
                     lblMessage.Text = .Item("MESSAGE")
 
                     Select Case .Item("MESSAGE")

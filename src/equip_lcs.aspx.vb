@@ -20,7 +20,7 @@ Public Class equip_lcs
                     lblLaneDirection.Text = .Item("LANE_DIRECTION")
 
                     If .Item("LANE_STATE") = "CLOSE" Then
-                        lblLCSState.Text = "<img src=images/icons/EQUIP_LCS.png />"
+                        lblLCSState.Text = "<img src=images/icons/EQUIP_LCS_CLOSE.png />"
                     Else
                         lblLCSState.Text = "<img src=images/icons/EQUIP_LCS.png />"
                     End If

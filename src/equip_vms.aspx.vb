@@ -39,7 +39,7 @@ Partial Public Class equip_vms
                 CtrVDisplayVMSMessage1.Visible = False
             End If
         Catch ex As Exception
-
+            Daltenor.Web.Framework.MsgBox.Show(UpdatePanel1, ex.Message, Daltenor.Web.Framework.MsgBox.MessageType.Error)
         End Try
 
     End Sub

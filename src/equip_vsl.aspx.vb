@@ -17,7 +17,7 @@ Public Class equip_vsl
 
                 lblSpeedLimit.Text = ds.Tables(0).Rows(i)("SPEED_LIMIT")
                 lblEquipName.Text = ds.Tables(0).Rows(i)("EQUIP_CODE")
-                lblEventDateTime.Text = Format(ds.Tables(0).Rows(i)("EVENT_DATETIME"), "dd-MMM-yyyy HH:mm:ss tt")
+                lblEventDateTime.Text = Format(ds.Tables(0).Rows(i)("EVENT_DATETIME"), "dd-MMM-yyyy hh:mm:ss tt")
                 lblSpeedLimitText.Text = ds.Tables(0).Rows(i)("SPEED_LIMIT")
                 lblMessage.Text = ds.Tables(0).Rows(i)("MESSAGE")
 

@@ -41,7 +41,7 @@ Public Class MapMarker_Card
                         Else 'redirect from project_card.aspx
                             sId = Me.Request.Params("ID")
                         End If
-                        Session("MapMarkerid") = sId
+                        ViewState("MapMarkerid") = sId
                         RetrieveRecord(sId)
                         FileUpload1.Visible = True
                         btnDeleteMarker.Visible = True
@@ -51,8 +51,8 @@ Public Class MapMarker_Card
             End If
 
         Catch ex As Exception
-            lblMessage.Text = ex.Message
-            Page.ClientScript.RegisterStartupScript(GetType(Page), "error", "<script type='text/javascript'>alert('" & ex.Message & "')</script>")
+            lblMessage.Text = Server.HtmlEncode(ex.Message)
+            Page.ClientScript.RegisterStartupScript(GetType(Page), "error", "<script type='text/javascript'>alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "')</script>")
         End Try
     End Sub
     Private Sub BindData4DTO()
@@ -113,7 +113,7 @@ Public Class MapMarker_Card
                         oCheckBox.Checked = False
                     Case "System.Web.UI.WebControls.RadioButton"
                         oRadioButton = CType(ctl, RadioButton)
-                        oRadioButton.Checked = True
+                        oRadioButton.Checked = False
                 End Select
             End If
         Next
@@ -145,7 +145,7 @@ Public Class MapMarker_Card
         End Try
         Return False
     End Function
-    Private Function IsImageFileName(ByVal fileName As String) As Boolean
+    Friend Shared Function IsImageFileName(ByVal fileName As String) As Boolean
         Dim ext As String = System.IO.Path.GetExtension(fileName)
         If String.IsNullOrEmpty(ext) Then Return False
         For Each codec As System.Drawing.Imaging.ImageCodecInfo In System.Drawing.Imaging.ImageCodecInfo.GetImageDecoders()
@@ -218,7 +218,7 @@ Public Class MapMarker_Card
 
             LoadMarkerImage()
         Catch ex As Exception
-            Throw New Exception("Cannot fill lists")
+            Throw New Exception("Cannot fill lists: " & ex.Message, ex)
         End Try
     End Sub
 
@@ -273,9 +273,14 @@ Public Class MapMarker_Card
         Try
             BindData4DTO()
             If Me.ViewState("RecAction") = RecordAction.EDIT.ToString Then
-                dto.ID = Me.Session("MapMarkerid")
+                dto.ID = Me.ViewState("MapMarkerid")
                 If dto.ID = 0 Then
                     dto.ID = hdfId.Value
+                End If
+                If FileUpload1.HasFile Then
+                    UploadSuccecess()
+                Else
+                    dto.IMAGE_FILE = DirectCast(svr.RetrieveDTO(dto.ID), Map_Marker_DTO).IMAGE_FILE
                 End If
                 svr.Update(dto)
             ElseIf Me.ViewState("RecAction") = RecordAction.NEW.ToString Then
@@ -357,7 +362,7 @@ Public Class MapMarker_Card
     End Function
 
     Protected Sub btnDeleteMarker_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDeleteMarker.Click
-        dto.ID = Me.Session("MapMarkerid")
+        dto.ID = Me.ViewState("MapMarkerid")
         Try
             Dim dbCommand As System.Data.Common.DbCommand
             dbCommand = db.GetSqlStringCommand("DELETE FROM MAP_MARKER WHERE ID = :ID")
@@ -417,14 +422,15 @@ Public Class MapMarker_Card
         mgMap = New MgMap()
         mgMap.Open(svcResource, "BASEMAP")
         mgSelection = New MgSelectionBase(mgMap, keys)
-        mgLayer = CType(mgSelection.GetLayers()(0), MgLayerBase)
-        Dim resID_Name As String
-        resourceID = New MgResourceIdentifier(mgLayer.GetFeatureSourceId())
-        Dim fs_schema As New MgFeatureSchema(mgLayer.GetFeatureClassName(), mgLayer.GetFeatureClassName())
-        Dim clsDef As MgClassDefinition = New MgClassDefinition
-        clsDef = svcFeature.GetClassDefinition(resourceID, "Default", "map_marker")
 
         If (Not mgSelection.GetLayers() Is Nothing) Then
+            mgLayer = CType(mgSelection.GetLayers()(0), MgLayerBase)
+            Dim resID_Name As String
+            resourceID = New MgResourceIdentifier(mgLayer.GetFeatureSourceId())
+            Dim fs_schema As New MgFeatureSchema(mgLayer.GetFeatureClassName(), mgLayer.GetFeatureClassName())
+            Dim clsDef As MgClassDefinition = New MgClassDefinition
+            clsDef = svcFeature.GetClassDefinition(resourceID, "Default", "map_marker")
+
             Dim options As MgFeatureQueryOptions = New MgFeatureQueryOptions()
             keys = mgSelection.GenerateFilter(mgLayer, mgLayer.GetFeatureClassName())
 
@@ -452,6 +458,7 @@ Public Class MapMarker_Card
                     End If
                 Next j
             End While
+            rdr.Close()
         End If
         Return resID
     End Function
@@ -467,5 +474,6 @@ Public Class MapMarker_Card
         'Load Data from SQL server in the field "CODE" and "DESCRIPTION"
         Me.cboDirection.DataBind()
         Me.cboDirection.Items.Insert(0, "Select Highway Direction")
+        Me.hfdFid.Value = ""
     End Sub
 End Class

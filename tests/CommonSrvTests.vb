@@ -36,6 +36,7 @@ Public Class CommonSrvTests
         Assert.Equal(4, srv.GetList(T, "").Rows.Count)
         Assert.Equal(1, srv.Delete(T, "TST"))
         Assert.False(srv.IsExist(T, "TST"))
+        Assert.Null(srv.GetInformation(T, "TST"))
         Assert.Equal(0, srv.GetList(T, "Tested").Rows.Count)
     End Sub
 

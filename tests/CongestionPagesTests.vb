@@ -44,9 +44,11 @@ Friend Module PageForm
         If data IsNot Nothing Then body.Write(data, 0, data.Length)
         put(vbCrLf & "--" & b & "--" & vbCrLf)
         Dim action As String = WebUtility.HtmlDecode(Regex.Match(html, "<form[^>]*action=""([^""]*)""").Groups(1).Value)
+        Dim url As New Uri(New Uri(c.LastUrl), action)
         Using w As New WebClient()
             w.Headers("Content-Type") = "multipart/form-data; boundary=" & b
-            Return Text.Encoding.UTF8.GetString(w.UploadData(New Uri(New Uri(c.LastUrl), action), body.ToArray))
+            w.Headers("Cookie") = c.Cookies.GetCookieHeader(url)
+            Return Text.Encoding.UTF8.GetString(w.UploadData(url, body.ToArray))
         End Using
     End Function
 End Module
@@ -155,6 +157,8 @@ Public Class CongestionPagesTests
     <Fact>
     Public Sub Card_WithAddMarkerAddsAMarkerToo()
         Dim html As String = c.PostBack(NewCard("KESAS-EB"), P & "chkAddMarker", Pairs(P & "chkAddMarker", "on"), False)
+        Assert.Contains("Cannot upload file", PostCard(c, html, "ctl00$btnSave", Pairs(P & "txtFromKM", "28", P & "txtToKM", "29", P & "txtDuration", "30", P & "txtDescription", "Jam notes"), "notes.txt", {65, 66}))
+        Assert.Equal(0L, Scalar("LLM2", "SELECT COUNT(*) FROM MAP_MARKER WHERE DESCRIPTION = 'Jam notes'"))
         html = PostCard(c, html, "ctl00$btnSave", Pairs(P & "txtFromKM", "24", P & "txtToKM", "25", P & "txtDuration", "30", P & "txtDescription", "Jam at Kota Kemuning", P & "cboCategory", "LC"), "jam.gif", {71, 73, 70})
         Assert.Contains("Record saved.", html)
         Assert.Equal("jam.gif", Scalar("WEBDB_CONN", "SELECT IMAGE_FILE FROM MAP_MARKER WHERE DESCRIPTION = 'Jam at Kota Kemuning'"))
@@ -176,6 +180,12 @@ Public Class CongestionPagesTests
         Assert.Contains("Record saved.", c.PostBack(html, "ctl00$btnSave", Pairs(P & "txtToKM", "16")))
         Assert.Equal(1L, Scalar("DPDB_CONN", "SELECT COUNT(*) FROM CONGESTION_REPORTING WHERE FROM_KM = 14 AND TO_KM = 16 AND FID > " & fid))
         Assert.Equal(0L, Scalar("LLM2", "SELECT COUNT(*) FROM CONGESTION_REPORTING WHERE SHOW_FLAG = 1 AND FID = " & fid))
+    End Sub
+
+    <Fact>
+    Public Sub Cards_ShowALoadErrorAsAnAlert()
+        Assert.Contains("integer: \""12\u0027\""')", c.GetPage("Congestion_Management_Card.aspx?action=EDIT&from_list=true&id=12'"))
+        Assert.Contains("integer: \""12\u0027\""')", c.GetPage("Map_Marker_Card.aspx?action=EDIT&SOURCE=FORM&ID=12'"))
     End Sub
 
     <Fact>

@@ -61,6 +61,13 @@ Public Class CongestionSrvTests
         Assert.Equal("KM out of range!", Assert.Throws(Of Exception)(Function() srv.Insert(noRoad)).Message)
         Assert.Equal(0L, Scalar("WEBDB_CONN", "SELECT COUNT(*) FROM CONGESTION_REPORTING WHERE FROM_KM IN (40, 1.5)"))
         Assert.Equal(0L, Scalar("LLM2", "SELECT COUNT(*) FROM CONGESTION_REPORTING WHERE FROM_KM IN (40, 1.5)"))
+        ' An update that cannot clip its new segment keeps the report and its old segment.
+        Dim d = Report("KESAS", "KESAS-WB", 8, 9, 60)
+        Assert.Equal(0, srv.Insert(d))
+        d.OLD_FID = Scalar("LLM2", "SELECT FID FROM CONGESTION_REPORTING WHERE HIGHWAY_DIRECTION_CODE = 'KESAS-WB' AND FROM_KM = 8")
+        d.pTo_Km = 90
+        Assert.Equal("KM out of range!", Assert.Throws(Of Exception)(Function() srv.Update(d)).Message)
+        Assert.Equal("8000-9000 H", Segment(d.OLD_FID))
     End Sub
 
     <Fact>

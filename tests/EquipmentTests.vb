@@ -60,6 +60,8 @@ Public Class EquipmentTests
         Dim lcs As String = c.GetPage("equip_lcs.aspx?Code=LCS-01")
         Assert.Contains("NORTHBOUND LANE 1", lcs)
         Assert.Contains("images/icons/EQUIP_LCS.png", lcs)
+        Scalar("LLM2", "INSERT INTO LCS_LOG_LATEST VALUES ('LCS-02', LOCALTIMESTAMP(0), 'SOUTHBOUND LANE 2', 'CLOSE')")
+        Assert.Contains("images/icons/EQUIP_LCS_CLOSE.png", c.GetPage("equip_lcs.aspx?Code=LCS-02"))
         Dim vsl As String = c.GetPage("equip_vsl.aspx?Code=VSL-01")
         Assert.Contains(">80<", vsl)
         Assert.Contains("REDUCE SPEED", vsl)

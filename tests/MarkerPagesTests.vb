@@ -37,6 +37,7 @@ Public Class MarkerPagesTests
         Assert.DoesNotContain("1", Ids(c.PostBack(html, P & "ddlMarkerType", Pairs(P & "ddlMarkerType", "RW"), False)))
         Dim tomorrow As String = Today.AddDays(1).ToString("dd-MMM-yyyy")
         Assert.Empty(Ids(c.PostBack(html, P & "txtFromDate", Pairs(P & "txtFromDate", tomorrow), False)))
+        Assert.Contains("alert('Error: ", c.PostBack(html, P & "txtFromDate", Pairs(P & "txtFromDate", "31-Feb-2024"), False))
         html = c.PostBack(html, "ctl00$btnSearch", Pairs("ctl00$txtSearch", "subang"))
         Assert.Equal({"1"}, Ids(html))
         html = c.PostBack(html, "ctl00$btnRow", Pairs("ctl00$hfdRow", "0"))
@@ -101,8 +102,25 @@ Public Class MarkerPagesTests
         Assert.Equal({"Edit test", "16", "NKVE-EB", "RW", "0"}, {f(P & "txtDescription"), f(P & "txtLocX"), f(P & "cboDirection"), f(P & "cboCategory"), f(P & "cboStatus")})
         Assert.Contains("src=""Upload_Image/crash.png""", html)
         Assert.Contains("Record saved.", c.PostBack(html, "ctl00$btnSave", Pairs(P & "txtDescription", "Edit test 2", P & "cboStatus", "1")))
-        Assert.Equal("1,1,1", Count("ID = " & id & " AND DESCRIPTION = 'Edit test 2' AND SHOW_STATUS = '1'"))
+        Assert.Equal("1,1,1", Count("ID = " & id & " AND DESCRIPTION = 'Edit test 2' AND SHOW_STATUS = '1' AND IMAGE_FILE = 'crash.png'"))
+        Dim png() As Byte = {137, 80, 78, 71, 13, 10, 26, 10}
+        Assert.Contains("Record saved.", PostCard(c, html, "ctl00$btnSave", Pairs(P & "txtDescription", "Edit test 3"), "edit-test.png", png))
+        Assert.Equal("1,1,1", Count("ID = " & id & " AND IMAGE_FILE = 'edit-test.png'"))
+        Assert.Equal(png.Length, New WebClient().DownloadData(SiteClient.Root & "Upload_Image/edit-test.png").Length)
         Assert.Contains("window.close();", c.PostBack(c.GetPage("Map_Marker_Card.aspx?action=EDIT&SOURCE=FORM&ID=" & id), P & "btnDeleteMarker"))
         Assert.Equal("0,0,0", Count("ID = " & id))
+    End Sub
+
+    <Fact>
+    Public Sub Card_SavesItsOwnMarkerWhateverOtherCardsTheSessionOpened()
+        Dim a As String = AddMarker("Window test A", "1 day"), b As String = AddMarker("Window test B", "1 day")
+        Dim first As String = c.GetPage("Map_Marker_Card.aspx?action=EDIT&SOURCE=FORM&ID=" & a)
+        c.GetPage("Map_Marker_Card.aspx?action=EDIT&SOURCE=FORM&ID=" & b)
+        Dim html As String = PostCard(c, NewCard(), "ctl00$btnSave", Pairs(P & "txtDescription", "Window test C", P & "txtLocX", "10"))
+        Assert.Contains("Record saved.", PostCard(c, html, "ctl00$btnSave", Pairs(P & "txtDescription", "Window test C2")))
+        Assert.Equal("1,1,1", Count("DESCRIPTION = 'Window test C2'"))
+        c.PostBack(first, P & "btnDeleteMarker")
+        Assert.Equal("0,0,0", Count("ID = " & a))
+        Assert.Equal("1,1,1", Count("ID = " & b & " AND DESCRIPTION = 'Window test B'"))
     End Sub
 End Class

@@ -53,7 +53,10 @@ Public Class MarkerSrvTests
 
         Dim c As New Map_Marker_DTO With {.DESCRIPTION = "Marker by coordinates", .LOCATION_X = "101.5", .LOCATION_Y = "3.1",
             .HIGHWAY_CODE = "NKVE", .pHigwhayDirection = "NKVE-WB", .MARKER_CATEGORY = "RW", .SHOW_STATUS = "1", .EXPIRY_DATE = Now.AddMinutes(30)}
+        ' Another user's marker with a higher ID, saved meanwhile, does not lend its ID to the copies.
+        Scalar("LLM2", "INSERT INTO MAP_MARKER (ID, DESCRIPTION, HIGHWAY_CODE, MARKER_CATEGORY) VALUES (900001, 'Other user', 'NKVE', 'RW')")
         Assert.Equal(0, srv.Insert(c))
+        Scalar("LLM2", "DELETE FROM MAP_MARKER WHERE ID = 900001")
         Assert.Equal(c.ID.ToString(), Map_Marker_Srv.GetCurrentId())
         Assert.Equal(101.5D, Scalar("WEBDB_CONN", "SELECT LOCATION_X FROM MAP_MARKER WHERE ID = " & c.ID))
 
@@ -63,6 +66,15 @@ Public Class MarkerSrvTests
                 Assert.Equal(0L, Scalar(cn, "SELECT COUNT(*) FROM MAP_MARKER WHERE ID = " & m.ID))
             Next
         Next
+    End Sub
+
+    <Fact>
+    Public Sub KmBeyondTheRoadFails()
+        Dim d As New Map_Marker_DTO With {.DESCRIPTION = "Beyond the road", .LOCATION_X = 0, .LOCATION_Y = 0, .pFrom_Km = 40, .pTo_Km = 40,
+            .HIGHWAY_CODE = "NKVE", .pHigwhayDirection = "NKVE-EB", .MARKER_CATEGORY = "RW", .SHOW_STATUS = "1", .EXPIRY_DATE = Now.AddMinutes(30),
+            .FID = Map_Marker_Srv.RetrievFid("NKVE", "NKVE-EB")}
+        Assert.Equal("KM out of range!", Assert.Throws(Of Exception)(Function() New Map_Marker_Srv().Insert(d)).Message)
+        Assert.Equal(0L, Scalar("WEBDB_CONN", "SELECT COUNT(*) FROM MAP_MARKER WHERE DESCRIPTION = 'Beyond the road'"))
     End Sub
 
     <Fact>

@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class SiteClient
     Public Const Root As String = "http://127.0.0.1:8080/"
-    Private ReadOnly _cookies As New CookieContainer
+    Public ReadOnly Cookies As New CookieContainer
     Public Property LastUrl As String
 
     Public Function GetPage(ByVal page As String) As String
@@ -71,7 +71,7 @@ Public Class SiteClient
 
     Private Function Send(ByVal url As String, ByVal body As String) As String
         Dim request As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
-        request.CookieContainer = _cookies
+        request.CookieContainer = Cookies
         request.AllowAutoRedirect = True
         If body IsNot Nothing Then
             request.Method = "POST"
