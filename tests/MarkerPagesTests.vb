@@ -118,9 +118,10 @@ Public Class MarkerPagesTests
         c.GetPage("Map_Marker_Card.aspx?action=EDIT&SOURCE=FORM&ID=" & b)
         Dim html As String = PostCard(c, NewCard(), "ctl00$btnSave", Pairs(P & "txtDescription", "Window test C", P & "txtLocX", "10"))
         Assert.Contains("Record saved.", PostCard(c, html, "ctl00$btnSave", Pairs(P & "txtDescription", "Window test C2")))
+        Assert.Equal("1,1,1", Count("ID = " & b & " AND DESCRIPTION = 'Window test B'"))
         Assert.Equal("1,1,1", Count("DESCRIPTION = 'Window test C2'"))
         c.PostBack(first, P & "btnDeleteMarker")
         Assert.Equal("0,0,0", Count("ID = " & a))
-        Assert.Equal("1,1,1", Count("ID = " & b & " AND DESCRIPTION = 'Window test B'"))
+        Assert.Equal("1,1,1", Count("ID = " & b))
     End Sub
 End Class
