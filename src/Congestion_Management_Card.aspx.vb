@@ -275,11 +275,11 @@ Public Class Congestion_Management_Card
             Else
                 If svr.CheckIfExist(dto) Then
                     daltenor.Web.Framework.MsgBox.Show(Master.PanelID, "Congestion already exist.")
-                    Master.ErrorCode = -1
-                    Return (-1)
+                    Master.ErrorCode = Status.Error
+                    Return Status.Error
                 End If
 
-                If svr.Insert(dto) = 0 Then
+                If svr.Insert(dto) = Status.Success Then
 
                     If chkAddMarker.Checked = True Then
 
@@ -293,7 +293,7 @@ Public Class Congestion_Management_Card
                         hdfId.Value = Map_Marker_Srv.GetCurrentId()
                     End If
                 Else
-                    Return (-1)
+                    Return Status.Error
                 End If
 
             End If
@@ -302,19 +302,19 @@ Public Class Congestion_Management_Card
                 RefreshMap()
             End If
 
-            If e.SaveType = 2 Then 'save and add new
+            If e.SaveType = SaveType.SaveAndNew Then
                 ViewState("RecAction") = RecordAction.NEW.ToString
 
                 txtFromKM.Text = ""
                 txtToKM.Text = ""
             End If
 
-            Return (0)
+            Return Status.Success
         Catch ex As Exception
             mFileLogger.WriteLine(1, "SaveRecord()", ex.Message)
             daltenor.Web.Framework.MsgBox.Show(Master.PanelID, ex.Message)
-            Master.ErrorCode = -1
-            Return (-1)
+            Master.ErrorCode = Status.Error
+            Return Status.Error
         End Try
 
     End Function
@@ -410,21 +410,21 @@ Public Class Congestion_Management_Card
         If Not IsNumeric(Me.txtFromKM.Text) Then
             MsgBox.Show(Master.PanelID, "Invalid [From KM]!")
             Me.txtFromKM.Focus()
-            Master.ErrorCode = -1
-            Return (-1)
+            Master.ErrorCode = Status.Error
+            Return Status.Error
         End If
 
         If Not IsNumeric(Me.txtToKM.Text) Then
             MsgBox.Show(Master.PanelID, "Invalid [To KM]!")
             Me.txtToKM.Focus()
-            Master.ErrorCode = -1
-            Return (-1)
+            Master.ErrorCode = Status.Error
+            Return Status.Error
         End If
 
         If String.IsNullOrEmpty(txtDuration.Text) Then
             MsgBox.Show(Master.PanelID, "Invalid [Duration]!")
-            Master.ErrorCode = -1
-            Return (-1)
+            Master.ErrorCode = Status.Error
+            Return Status.Error
         End If
 
 

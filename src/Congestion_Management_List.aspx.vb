@@ -231,7 +231,7 @@ Public Class Congestion_Management_List
 
             Try
                 i = svr.Delete(dto)
-                If i = 0 Then    '0=SUCCESS
+                If i = Status.Success Then
                     sMsg = "Congestions deleted."
                 ElseIf i = 1 Then  '1=NO RECORDS TO DELETE
                     sMsg = "No congestions to be deleted."

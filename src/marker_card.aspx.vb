@@ -291,7 +291,7 @@ Public Class MapMarker_Card
                     hdfId.Value = Map_Marker_Srv.GetCurrentId
                 End If
             End If
-            If (e.SaveType = 2) Then 'Save & New clicked
+            If (e.SaveType = SaveType.SaveAndNew) Then
                 Me.ViewState("RecAction") = RecordAction.NEW.ToString
                 txtDescription.Text = ""
                 txtLocX.Text = ""
