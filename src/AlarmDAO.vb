@@ -32,7 +32,6 @@ Public Class AlarmDAO
         Dim sql As String
         sql = "SELECT EQUIP_CODE, DESCRIPTION, STATUS "
         sql += "FROM ALARM_LOG WHERE EQUIP_CODE IN (SELECT CODE FROM EQUIP_PROFILE WHERE EQUIP_GROUP_CODE=:EQUIP_GROUP_CODE) AND UPPER(STATUS) <> 'RECOVERED'"
-        Dim reader As IDataReader = Nothing
         Try
             Dim cmd As DbCommand = db.GetSqlStringCommand(sql)
             db.AddInParameter(cmd, "EQUIP_GROUP_CODE", DbType.String, pEquipmentGroupCode)

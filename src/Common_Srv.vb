@@ -225,7 +225,6 @@ Public Class Common_Srv
     End Function
 
     Public Function Delete(ByVal pTablename As String, ByVal pCode As String) As Integer
-        Dim iRet As Integer = -1
         Try
             Dim cmd As DbCommand
             cmd = db.GetSqlStringCommand("DELETE " & pTablename & " WHERE CODE=:CODE")
@@ -237,7 +236,6 @@ Public Class Common_Srv
     End Function
 
     Public Function Update(ByVal pTablename As String, ByVal dto As Simple_Type_DTO) As Integer
-        Dim blnRet As Boolean = False
         Dim sql As New StringBuilder
         sql.Append("UPDATE " & pTablename & " SET ")
         sql.Append(" DESCRIPTION=:DESCRIPTION")

@@ -314,8 +314,7 @@ Public Class Congest_Mngt_Srv
     ''' Always returns Nothing.
     ''' </summary>
     Public Function RetrieveDR(ByVal param As String) As IDataReader Implements Daltenor.Web.Framework.IBaseSrv.RetrieveDR
-        Dim lDR As IDataReader
-        Return lDR
+        Return Nothing
     End Function
 
     ''' <summary>

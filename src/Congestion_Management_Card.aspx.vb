@@ -102,12 +102,10 @@ Public Class Congestion_Management_Card
 
         ' get the selected features
         If (_selection.GetLayers() IsNot Nothing) Then 'there's no selected layer and feature, just disable the function
-            Dim _layer As MgLayerBase = (_selection.GetLayers()(0))
+            Dim _layer As MgLayerBase = _selection.GetLayers()(0)
             Dim _resource As MgResourceIdentifier = New MgResourceIdentifier(_layer.GetFeatureSourceId())
-            Dim _schema As MgFeatureSchema = New MgFeatureSchema(_layer.GetFeatureClassName(), _layer.GetFeatureClassName())
 
-            Dim [myClass] As MgClassDefinition = New MgClassDefinition
-            [myClass] = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
+            Dim [myClass] As MgClassDefinition = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
 
             ' get the features intersecting the selection geometry
             Dim strIdentityProp As String

@@ -219,7 +219,6 @@ Public Class Congestion_Management_List
 
     Protected Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         Dim i As Integer
-        Dim ds As DataSet = New DataSet()
         Dim sMsg As String = ""
         Dim sFID As String = ""
 

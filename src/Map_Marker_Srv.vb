@@ -403,7 +403,6 @@ Public Class Map_Marker_Srv
                 Dim oCmd As DbCommand = db.GetSqlStringCommand(lQuery)
                 ' One value is bound to all six :DESCRIPTION references.
                 db.AddInParameter(oCmd, "DESCRIPTION", DbType.String, "%" & param & "%")
-                Dim ds As New DataSet
                 Return db.ExecuteDataSet(oCmd)
             End If
         Catch ex As Exception
@@ -439,7 +438,6 @@ Public Class Map_Marker_Srv
             ' Coordinates are derived from the kilometre the same way as in Insert. The
             ' existing ID is used because no new sequence value is drawn here.
             If (DTO.LOCATION_X = 0) Then
-                DTO.ID = DTO.ID
                 InsertFromToKM(DTO.ID, DTO.FID, DTO.pFrom_Km)
                 GetFromToKMSpatial(DTO.ID, DTO.LOCATION_X, DTO.LOCATION_Y)
                 UpdateMarkerLocation(DTO.ID, DTO.pFrom_Km, DTO.pTo_Km, DTO.LOCATION_X, DTO.LOCATION_Y)

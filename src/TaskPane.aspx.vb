@@ -22,7 +22,7 @@ Partial Public Class TaskPane
         Dim ds As New DataSet
         Dim sql As String = "SELECT CODE, DESCRIPTION,HIGHWAY_NO,HIGHWAY_ID FROM HIGHWAY_PROFILE WHERE STATUS=1 ORDER BY DESCRIPTION"
 
-        If Server.HtmlEncode(Request.Params("WEBLAYOUT").Contains("LLMWEB")) Then
+        If Request.Params("WEBLAYOUT").Contains("LLMWEB") Then
             ds = webDB.ExecuteDataSet(CommandType.Text, sql)
         Else
             ds = db.ExecuteDataSet(CommandType.Text, sql)
@@ -60,8 +60,7 @@ Partial Public Class TaskPane
             Dim filterOption As MgFeatureQueryOptions = New MgFeatureQueryOptions()
             filterOption.SetFilter("No_Jalan = '" & Replace(HighwayNo, "'", "''") & "'")
             '-- how we query or filter the features 
-            Dim tempResource As New MgResourceIdentifier(layer.GetFeatureSourceId)
-            layerFeatureResource = tempResource
+            layerFeatureResource = New MgResourceIdentifier(layer.GetFeatureSourceId)
             Dim featureReader As MgFeatureReader = featureService.SelectFeatures(layerFeatureResource, layer.GetFeatureClassName, filterOption)
             '-- retrieve the feature and load it to feature reader
             '-- Retrieve javascript selection string of the feature in Xml format
@@ -89,11 +88,8 @@ Partial Public Class TaskPane
         Try
             Dim myItem As RepeaterItem = e.Item
             If myItem.ItemType = ListItemType.Item OrElse myItem.ItemType = ListItemType.AlternatingItem Then
-                Dim lblHighwayCode As New Label
-                Dim lblCode As New Label
-
-                lblHighwayCode = myItem.FindControl("lblHighwayCode")
-                lblCode = myItem.FindControl("lblCode")
+                Dim lblHighwayCode As Label = myItem.FindControl("lblHighwayCode")
+                Dim lblCode As Label = myItem.FindControl("lblCode")
 
 
                 If e.CommandName = "goToHighway" Then
@@ -163,9 +159,7 @@ Partial Public Class TaskPane
 
             Dim layer As MgLayerBase = currentMapDefinition.GetLayers.GetItem(LAYERNAME)
             Dim resource As New MgResourceIdentifier(layer.GetFeatureSourceId)
-            Dim fsclass As New MgFeatureSchema(layer.GetFeatureClassName, layer.GetFeatureClassName)
             Dim featClassDef As MgClassDefinition
-            featClassDef = New MgClassDefinition
             Dim PRecord As Integer = 0
             Dim myFeatureReader As MgFeatureReader
             Dim PropertyName As String

@@ -48,8 +48,8 @@ Public Class equip_cctv
         End If
 
         If (Request.Params("ImagePath") Is Nothing) Then
-            lblTitle.Text = Server.HtmlEncode(caId.ToString.Replace("_", " ")) & "<br />"
-            Page.Title = caId.ToString.Replace("_", " ")
+            lblTitle.Text = Server.HtmlEncode(caId.Replace("_", " ")) & "<br />"
+            Page.Title = caId.Replace("_", " ")
         End If
     End Sub
 End Class

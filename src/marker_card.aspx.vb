@@ -96,7 +96,6 @@ Public Class MapMarker_Card
         Dim ctl As Control
         Dim ctlType As String
         Dim oTextBox As TextBox
-        Dim oDropDownList As DropDownList
         Dim oCheckBox As CheckBox
         Dim oRadioButton As RadioButton
         For Each ctl In parent.Controls
@@ -383,14 +382,14 @@ Public Class MapMarker_Card
     Private Function RefreshMap() As Integer
         Dim jsArray As String
         jsArray = "window.opener.mapFrame.Refresh();"
-        ScriptManager.RegisterStartupScript(CType(Master.PanelID, Control), Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
+        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
 
     End Function
     'Call a javascript close the window when save is done
     Private Function CloseWindow() As Integer
         Dim jsArray As String
         jsArray = "window.close();"
-        ScriptManager.RegisterStartupScript(CType(Master.PanelID, Control), Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
+        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
 
     End Function
     'Tunnel through to MapGuide and retrieve user selected feature in DBS
@@ -398,12 +397,10 @@ Public Class MapMarker_Card
         Dim resID As Integer
 
 
-        Dim strServer As String = Session
-        Dim webConfigurationFile As String = MG_CONFIG
-        MapGuideApi.MgInitializeWebTier(webConfigurationFile)
+        MapGuideApi.MgInitializeWebTier(MG_CONFIG)
 
         'connect to MapGuide
-        Dim userInfo As MgUserInformation = New MgUserInformation(strServer)
+        Dim userInfo As MgUserInformation = New MgUserInformation(Session)
         Dim siteConn As MgSiteConnection = New MgSiteConnection()
         Dim svcResource As MgResourceService
         Dim svcFeature As MgFeatureService
@@ -414,9 +411,7 @@ Public Class MapMarker_Card
         Dim mgLayer As MgLayerBase
         Dim mgSelection As MgSelectionBase
         Dim keys As String
-        Dim TmpKeys As String
-        TmpKeys = Key
-        keys = System.Web.HttpUtility.UrlDecode(TmpKeys)
+        keys = System.Web.HttpUtility.UrlDecode(Key)
         svcResource = CType(siteConn.CreateService(MgServiceType.ResourceService), MgResourceService)
         svcFeature = CType(siteConn.CreateService(MgServiceType.FeatureService), MgFeatureService)
         mgMap = New MgMap()
@@ -424,12 +419,10 @@ Public Class MapMarker_Card
         mgSelection = New MgSelectionBase(mgMap, keys)
 
         If (Not mgSelection.GetLayers() Is Nothing) Then
-            mgLayer = CType(mgSelection.GetLayers()(0), MgLayerBase)
+            mgLayer = mgSelection.GetLayers()(0)
             Dim resID_Name As String
             resourceID = New MgResourceIdentifier(mgLayer.GetFeatureSourceId())
-            Dim fs_schema As New MgFeatureSchema(mgLayer.GetFeatureClassName(), mgLayer.GetFeatureClassName())
-            Dim clsDef As MgClassDefinition = New MgClassDefinition
-            clsDef = svcFeature.GetClassDefinition(resourceID, "Default", "map_marker")
+            Dim clsDef As MgClassDefinition = svcFeature.GetClassDefinition(resourceID, "Default", "map_marker")
 
             Dim options As MgFeatureQueryOptions = New MgFeatureQueryOptions()
             keys = mgSelection.GenerateFilter(mgLayer, mgLayer.GetFeatureClassName())

@@ -51,11 +51,6 @@ Namespace OSGeo.MapGuide
         End Function
     End Class
 
-    Public Class MgFeatureSchema
-        Public Sub New(ByVal name As String, ByVal description As String)
-        End Sub
-    End Class
-
     Public Class MgFeatureQueryOptions
         Friend Filter As String
 
