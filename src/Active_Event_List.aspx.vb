@@ -14,7 +14,6 @@ Public Class Active_Event_List
     Implements Daltenor.Web.Framework.IMasterList
 
 
-    Dim svrEquipment_Type As New Map_Marker_Srv
     Dim srvMapMarker As New Map_Marker_Srv
     Dim dtoMap_Marker As New Map_Marker_DTO
 
@@ -24,7 +23,7 @@ Public Class Active_Event_List
         End Get
     End Property
 
-    Private Sub Equipment_Type_List_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+    Private Sub Active_Event_List_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
         Me.Master.ProgramName = "Active Event - List"
         Title = "Traffic Portal"
         ' Master events are wired in Init so they are attached before the master raises them.
@@ -144,7 +143,7 @@ Public Class Active_Event_List
 
     Public Function RetrieveRecord(ByVal searchStr As String) As Integer Implements IMasterList.RetrieveRecord
 
-        Dim objDT As DataTable = svrEquipment_Type.Retrieve(searchStr, ddlHighway.SelectedValue, ddlMarkerType.SelectedValue, txtFromDate.Text, txtToDate.Text).Tables(0)
+        Dim objDT As DataTable = srvMapMarker.Retrieve(searchStr, ddlHighway.SelectedValue, ddlMarkerType.SelectedValue, txtFromDate.Text, txtToDate.Text).Tables(0)
         Master.ParentGridView.DataSource = objDT
         Master.ParentGridView.DataBind()
         Return 0

@@ -105,7 +105,7 @@ Public Class Congestion_Management_Card
             Dim _layer As MgLayerBase = _selection.GetLayers()(0)
             Dim _resource As MgResourceIdentifier = New MgResourceIdentifier(_layer.GetFeatureSourceId())
 
-            Dim [myClass] As MgClassDefinition = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
+            Dim classDefinition As MgClassDefinition = _featureService.GetClassDefinition(_resource, "Schema1", "Jalan_Lebuhraya_wgs")
 
             ' get the features intersecting the selection geometry
             Dim strIdentityProp As String
@@ -121,7 +121,7 @@ Public Class Congestion_Management_Card
             mdfFeatureReader = _featureService.SelectFeatures(_resource, _layer.GetFeatureClassName(), qOptions)
 
             'Retrieve Identity Property Name for new Layer from MG Feature Service
-            Dim identityProps As MgPropertyDefinitionCollection = [myClass].GetIdentityProperties()
+            Dim identityProps As MgPropertyDefinitionCollection = classDefinition.GetIdentityProperties()
             For i As Integer = 0 To identityProps.GetCount - 1
                 prop = identityProps.GetItem(i)
                 strIdentityProp = prop.GetName
@@ -129,8 +129,8 @@ Public Class Congestion_Management_Card
 
             'Retrieve Feature ID
             While mdfFeatureReader.ReadNext()
-                For i As Integer = 0 To [myClass].GetProperties().GetCount - 1
-                    Dim propDef = [myClass].GetProperties().GetItem(i)
+                For i As Integer = 0 To classDefinition.GetProperties().GetCount - 1
+                    Dim propDef = classDefinition.GetProperties().GetItem(i)
                     If (propDef.GetPropertyType() = MgFeaturePropertyType.DataProperty) Then
                         If propDef.GetName() = "BulkCopy_id" Then
                             retFID = mdfFeatureReader.GetInt64("BulkCopy_id")

@@ -72,8 +72,8 @@ Public Class MapMarker_Card
             End If
             .Duration = IIf(txtDuration.Text = "", 0, txtDuration.Text)
             If Not String.IsNullOrEmpty(txtDuration.Text) Then
-                Dim txtData As Double = CDbl(txtDuration.Text)
-                .EXPIRY_DATE = Date.Now.AddMinutes(txtData)
+                Dim minute As Double = CDbl(txtDuration.Text)
+                .EXPIRY_DATE = Date.Now.AddMinutes(minute)
             Else
                 .EXPIRY_DATE = CDate(txtExpiryDate.Text + " " + cboExpiryHour.SelectedItem.Text + ":" + cboExpiryMinute.SelectedItem.Text)
             End If
@@ -190,12 +190,12 @@ Public Class MapMarker_Card
             cboCategory.DataTextField = "DESCRIPTION"
             cboCategory.DataValueField = "CODE"
             cboCategory.DataBind()
-            Dim fo As New Hashtable
+            Dim markerTable As New Hashtable
             If cat.Tables(0).Rows.Count > 0 Then
                 For Each catRow As DataRow In cat.Tables(0).Rows
-                    fo.Add(catRow(0), catRow(2))
+                    markerTable.Add(catRow(0), catRow(2))
                 Next
-                Me.Session("MARKER_ICON") = fo
+                Me.Session("MARKER_ICON") = markerTable
             End If
             Dim dtetime As DateTime = DateTime.Now
             Dim hr As Integer = dtetime.Hour
@@ -380,16 +380,16 @@ Public Class MapMarker_Card
     End Sub
     'Call a javascript function to refresh the map when called by Map
     Private Function RefreshMap() As Integer
-        Dim jsArray As String
-        jsArray = "window.opener.mapFrame.Refresh();"
-        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
+        Dim script As String
+        script = "window.opener.mapFrame.Refresh();"
+        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, script, True)
 
     End Function
     'Call a javascript close the window when save is done
     Private Function CloseWindow() As Integer
-        Dim jsArray As String
-        jsArray = "window.close();"
-        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, jsArray, True)
+        Dim script As String
+        script = "window.close();"
+        ScriptManager.RegisterStartupScript(Master.PanelID, Master.PanelID.GetType(), Guid.NewGuid.ToString, script, True)
 
     End Function
     'Tunnel through to MapGuide and retrieve user selected feature in DBS

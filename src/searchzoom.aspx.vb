@@ -45,13 +45,13 @@ Partial Public Class searchzoom
         Dim featureReader As MgFeatureReader = featureService.SelectFeatures(layerFeatureResource, layer.GetFeatureClassName(), queryOptions)
 
 
-        Dim msg As MgSelection
+        Dim selection As MgSelection
         Dim selectionXml As String
 
-        msg = New MgSelection(map)
-        msg.AddFeatures(layer, featureReader, 0)
+        selection = New MgSelection(map)
+        selection.AddFeatures(layer, featureReader, 0)
 
-        selectionXml = msg.ToXml()
+        selectionXml = selection.ToXml()
         featureReader.Close()
         ZoomInSelection(selectionXml)
 
@@ -59,11 +59,11 @@ Partial Public Class searchzoom
     End Function
 
     Private Function ZoomInSelection(ByVal selectionXml As String) As Integer
-        Dim Msg As String
+        Dim script As String
 
 
-        Msg = "parent.parent.parent.parent.viewerFrame.mapFrame.SetSelectionXML('" & selectionXml & "');parent.parent.parent.parent.viewerFrame.mapFrame.ExecuteMapAction(30);"
-        ScriptManager.RegisterStartupScript(Me, Page.GetType(), Guid.NewGuid().ToString(), Msg, True)
+        script = "parent.parent.parent.parent.viewerFrame.mapFrame.SetSelectionXML('" & selectionXml & "');parent.parent.parent.parent.viewerFrame.mapFrame.ExecuteMapAction(30);"
+        ScriptManager.RegisterStartupScript(Me, Page.GetType(), Guid.NewGuid().ToString(), script, True)
 
     End Function
 
