@@ -31,7 +31,6 @@ Public Class Congest_Mngt_Srv
     ''' with no shared transaction, so a failure partway keeps the earlier steps.
     ''' </summary>
     Public Function Delete(ByVal dto As Daltenor.Web.Framework.BaseDTO) As Integer Implements Daltenor.Web.Framework.IBaseSrv.Delete
-        Dim ds As New DataSet
         Dim cmd As DbCommand
 
         Try
@@ -66,8 +65,6 @@ Public Class Congest_Mngt_Srv
             Return 0
         Catch ex As Exception
             Return -1
-        Finally
-            ds = Nothing
         End Try
     End Function
 
