@@ -37,9 +37,9 @@ Public Class MapTests
         Dim q = OpenMap("?type=TMCMAP")
         Assert.Equal("Library://LLMTRAFIK/5_LAYOUTS/LLMTRAFIK.WebLayout", q("WEBLAYOUT"))
         Assert.Matches("^[0-9a-f-]{36}_en$", q("SESSION"))
-        ' any other type goes by the hour: 21 to 6 o'clock, minute 59 excepted, is the night layout
+        ' any other type goes by the hour: 21 to 6 o'clock is the night layout
         Dim n As Date = Now
-        Dim night As Boolean = n.Hour >= 21 And n.Minute < 59 Or n.Hour <= 6 And n.Minute < 59
+        Dim night As Boolean = n.Hour >= 21 Or n.Hour <= 6
         Assert.Equal(If(night, "Library://LLMTRAFIK/5_LAYOUTS/LLMWEB_UNKNOWN.WebLayout", "Library://LLMTRAFIK/5_LAYOUTS/LLMWEB.WebLayout"), OpenMap("?type=WEB")("WEBLAYOUT"))
     End Sub
 
