@@ -150,16 +150,7 @@ Public Class Congest_Mngt_Srv
         Dim cnnWEB As IDbConnection = webDB.CreateConnection()
         Dim cnnDP As IDbConnection = dpDB.CreateConnection()
 
-        Try
-            cnn.Open()
-            cnnWEB.Open()
-            cnnDP.Open()
-        Catch
-            cnn.Close()
-            cnnWEB.Close()
-            cnnDP.Close()
-            Throw
-        End Try
+        OpenAll(cnn, cnnWEB, cnnDP)
 
         Dim trans As IDbTransaction = cnn.BeginTransaction()
         Dim transWEB As IDbTransaction = cnnWEB.BeginTransaction()
@@ -277,6 +268,23 @@ Public Class Congest_Mngt_Srv
             cnnDP.Close()
         End Try
     End Function
+
+    ''' <summary>
+    ''' Opens the connections; if one cannot be opened, all are closed again and the error is
+    ''' rethrown.
+    ''' </summary>
+    Private Shared Sub OpenAll(ByVal ParamArray connections() As IDbConnection)
+        Try
+            For Each cnn As IDbConnection In connections
+                cnn.Open()
+            Next
+        Catch
+            For Each cnn As IDbConnection In connections
+                cnn.Close()
+            Next
+            Throw
+        End Try
+    End Sub
 
     ''' <summary>
     ''' True when a shown, unexpired report on the same highway and direction contains either
@@ -481,16 +489,7 @@ Public Class Congest_Mngt_Srv
         Dim cnnWEB As IDbConnection = webDB.CreateConnection()
         Dim cnnDP As IDbConnection = dpDB.CreateConnection()
 
-        Try
-            cnn.Open()
-            cnnWEB.Open()
-            cnnDP.Open()
-        Catch
-            cnn.Close()
-            cnnWEB.Close()
-            cnnDP.Close()
-            Throw
-        End Try
+        OpenAll(cnn, cnnWEB, cnnDP)
 
         Dim trans As IDbTransaction = cnn.BeginTransaction()
         Dim transWEB As IDbTransaction = cnnWEB.BeginTransaction()

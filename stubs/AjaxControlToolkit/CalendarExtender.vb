@@ -12,11 +12,9 @@ Namespace AjaxControlToolkit
         Public Property TargetControlID As String
         Public Property Format As String = "d"
         Public Property PopupButtonID As String
-        Public Property Enabled As Boolean = True
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
-            If Not Enabled Then Return
             Dim target As TextBox = TryCast(NamingContainer.FindControl(TargetControlID), TextBox)
             If target Is Nothing Then Return
             target.Attributes("placeholder") = Format

@@ -15,10 +15,6 @@ Namespace OSGeo.MapGuide
         Public Function GetFeatureClassName() As String
             Return FeatureClassName
         End Function
-
-        Friend Function ClassDefinition() As MgClassDefinition
-            Return MgFeatureService.FindClass(FeatureSourceId, FeatureClassName)
-        End Function
     End Class
 
     Public Class MgLayer
@@ -63,17 +59,11 @@ Namespace OSGeo.MapGuide
     End Class
 
     Public Class MgSelectionBase
-        Protected ReadOnly Map As MgMap
         ' identity values of the selected features, by layer
         Protected ReadOnly Selected As New Dictionary(Of MgLayerBase, List(Of String))
 
-        Protected Sub New(ByVal map As MgMap)
-            Me.Map = map
-        End Sub
-
         ''' <summary>Reads a selection written by MgSelection.ToXml; its layers are found in the map.</summary>
         Public Sub New(ByVal map As MgMap, ByVal xmlSelectionString As String)
-            Me.New(map)
             If String.IsNullOrEmpty(xmlSelectionString) Then Return
             For Each l As XElement In XElement.Parse(xmlSelectionString).Elements("Layer")
                 Selected(map.GetLayers().GetItem(l.@id)) = l.Descendants("ID").Select(Function(i) i.Value).ToList()
@@ -100,7 +90,7 @@ Namespace OSGeo.MapGuide
         Inherits MgSelectionBase
 
         Public Sub New(ByVal map As MgMap)
-            MyBase.New(map)
+            MyBase.New(map, Nothing)
         End Sub
 
         ''' <summary>Adds the reader's features (all of them when nFeatures is 0) by their identity value.</summary>
